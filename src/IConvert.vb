@@ -33,7 +33,7 @@ Public Class IConvert
                 If Deger.EditValue.ToString.Trim = "" Then
                     tmpStr = ""
                 Else
-                    tmpStr = CType(Deger.EditValue, Date).ToString("yyyyMMdd HH:mm")
+                    tmpStr = CType(Deger.EditValue, DateTimeOffset).ToString("yyyyMMdd HH:mm")
                 End If
             End If
             Return tmpStr

@@ -2,10 +2,10 @@ Public Class TarihFark
 
 
     Public Function YasHesapla(Dt1 As Date, Dt2 As Date) As Integer
-        ' Division gives a Double that is rounded on return, so 548 days yields 2, not 1.
+        ' Integer division drops the part year, so 548 days yields 1 and 364 days 0.
         Try
 
-            Return ((Dt2 - Dt1).Days / 365)
+            Return ((Dt2 - Dt1).Days \ 365)
         Catch ex As Exception
             Throw ex
         End Try
