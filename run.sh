@@ -15,7 +15,7 @@ if [ -n "$need" ]; then
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need >/dev/null
 fi
 
-port=${SQL_PORT:-14330}
+port=14330
 scripts=(src/Schema.sql)
 [ "$mode" = example ] && scripts+=(example/Ornek.sql)
 dotnet build stubs/SqlServer -c Release -o build/SqlServer -v q -nologo
