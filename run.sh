@@ -8,8 +8,7 @@ cd "$(dirname "$0")"
 mode=${1:-test}
 need=""
 command -v mono >/dev/null || need="mono-complete"
-command -v xvfb-run >/dev/null || need="$need xvfb"
-command -v xauth >/dev/null || need="$need xauth"
+command -v Xvfb >/dev/null || need="$need xvfb"
 if [ -n "$need" ]; then
   apt-get update -qq
   DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need >/dev/null
@@ -22,19 +21,32 @@ dotnet build stubs/SqlServer -c Release -o build/SqlServer -v q -nologo
 data=$(mktemp -d)
 dotnet build/SqlServer/SqlServer.dll "$port" "$data" "${scripts[@]}" &
 server=$!
-trap 'kill $server 2>/dev/null; rm -rf "$data"' EXIT
+xserver=""
+trap 'kill $server $xserver 2>/dev/null; rm -rf "$data"' EXIT
 for _ in $(seq 100); do
   (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null && break
   kill -0 $server 2>/dev/null || { echo "the SQL Server stand-in did not start" >&2; exit 1; }
   sleep 0.2
 done
 
+# WinForms needs an X display: Xvfb takes the first free display number itself (-displayfd),
+# and writes it when it is ready; xvfb-run went on without a display when its own tries failed.
+if [ "$mode" = test ] || [ -z "${DISPLAY:-}" ]; then
+  Xvfb -displayfd 3 -nolisten tcp -screen 0 1280x1024x24 3>"$data/display" 2>"$data/xvfb.log" &
+  xserver=$!
+  for _ in $(seq 150); do
+    [ -s "$data/display" ] || ! kill -0 $xserver 2>/dev/null && break
+    sleep 0.2
+  done
+  [ -s "$data/display" ] || { cat "$data/xvfb.log" >&2; echo "Xvfb did not start" >&2; exit 1; }
+  export DISPLAY=":$(cat "$data/display")"
+fi
 export MONO_IOMAP=all
 export SQL_CONNECTION="Data Source=127.0.0.1,$port;Initial Catalog=HR;User ID=sa;Password=sa;Encrypt=False"
 case "$mode" in
-  test) xvfb-run -a dotnet test tests ;;
+  test) dotnet test tests ;;
   example)
     dotnet build example -v q -nologo
-    if [ -n "${DISPLAY:-}" ]; then mono example/bin/Debug/net48/Ornek.exe; else xvfb-run -a mono example/bin/Debug/net48/Ornek.exe; fi ;;
+    mono example/bin/Debug/net48/Ornek.exe ;;
   *) echo "usage: ./run.sh test|example" >&2; exit 2 ;;
 esac
