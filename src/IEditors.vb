@@ -39,7 +39,7 @@ Public Class ISnap
             da.Fill(Per)
             ds.Tables.Add(Per)
             Cm.Parameters.Clear()
-            Cm.CommandText = "select * from " & ObredexCommon.Islemler.IKName & "..TIK_PERYAKINLIK WHERE PERYAKPERID=@pPERYAKPERID"
+            Cm.CommandText = "select * from [" & ObredexCommon.Islemler.IKName.Replace("]", "]]") & "]..TIK_PERYAKINLIK WHERE PERYAKPERID=@pPERYAKPERID"
             Cm.Parameters.AddWithValue("@pPERYAKPERID", PerId)
             da.Fill(PerYak)
             ds.Tables.Add(PerYak)
@@ -51,6 +51,8 @@ Public Class ISnap
 
         Catch ex As Exception
             Throw ex
+        Finally
+            Baglan.Close()
         End Try
     End Sub
     Public Sub SnapDocumentLoad(snap As DevExpress.Snap.SnapControl, DosKod As String)
@@ -74,7 +76,7 @@ Public Class ISnap
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 

@@ -174,8 +174,8 @@ Public Class Repository
     ''' bind. The connection it opens is its own and is closed before returning.
     ''' </summary>
     Public Function TutanakKarar(Con As SqlConnection, Catalog As String) As DataTable
+        Dim sqlCon As SqlConnection = New SqlConnection
         Try
-            Dim sqlCon As SqlConnection = New SqlConnection
             sqlCon.ConnectionString = Con.ConnectionString
             If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             sqlCon.Open()
@@ -192,6 +192,8 @@ Public Class Repository
             Return dt
         Catch ex As Exception
             Throw ex
+        Finally
+            sqlCon.Close()
         End Try
     End Function
 
@@ -274,6 +276,7 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Connection As System.Data.SqlClient.SqlConnection, ByVal Catalog As String, Durum As DurumTip)
+            Dim Con As SqlConnection = New SqlConnection
             Try
                 Dim sorgu As String = ""
                 ' Tümü drops rows whose SIRDURUM is empty or NULL, because NULL <> '' is not true
@@ -287,7 +290,6 @@ Public Class Repository
                     sorgu = "WHERE SIRDURUM = 'Pasif' ORDER BY name"
                 End If
 
-                Dim Con As SqlConnection = New SqlConnection
                 Con.ConnectionString = Connection.ConnectionString
                 If Con.State = ConnectionState.Open Then Con.Close()
                 Con.Open()
@@ -306,6 +308,8 @@ Public Class Repository
                 If Con.State = ConnectionState.Open Then Con.Close()
             Catch ex As Exception
                 Throw ex
+            Finally
+                Con.Close()
             End Try
         End Sub
     End Class
@@ -341,8 +345,8 @@ Public Class Repository
         ''' order.
         ''' </summary>
         Public Function IlDoldur() As DataTable
+            Dim locNewCon As SqlConnection = New SqlConnection(con.ConnectionString)
             Try
-                Dim locNewCon As SqlConnection = New SqlConnection(con.ConnectionString)
                 If locNewCon.State = ConnectionState.Open Then locNewCon.Close()
                 locNewCon.Open()
                 Dim sqlCommand As SqlCommand = New SqlCommand
@@ -360,6 +364,8 @@ Public Class Repository
                 Return locDT
             Catch ex As Exception
                 Throw
+            Finally
+                locNewCon.Close()
             End Try
         End Function
 
@@ -384,8 +390,8 @@ Public Class Repository
         ''' the country, in BOLGEITEMNO order.
         ''' </summary>
         Public Function IlceDoldur() As DataTable
+            Dim locNewCon As SqlConnection = New SqlConnection(con.ConnectionString)
             Try
-                Dim locNewCon As SqlConnection = New SqlConnection(con.ConnectionString)
                 If locNewCon.State = ConnectionState.Open Then locNewCon.Close()
                 locNewCon.Open()
                 Dim sqlCommand As SqlCommand = New SqlCommand
@@ -402,6 +408,8 @@ Public Class Repository
                 Return locDT
             Catch ex As Exception
                 Throw
+            Finally
+                locNewCon.Close()
             End Try
         End Function
 
@@ -452,8 +460,8 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Con As SqlConnection, ByVal Catalog As String)
+            Dim sqlCon As SqlConnection = New SqlConnection
             Try
-                Dim sqlCon As SqlConnection = New SqlConnection
                 sqlCon.ConnectionString = Con.ConnectionString
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
                 sqlCon.Open()
@@ -465,6 +473,8 @@ Public Class Repository
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw ex
+            Finally
+                sqlCon.Close()
             End Try
         End Sub
     End Class
@@ -476,6 +486,7 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Con As SqlConnection, ByVal Catalog As String, Firma As Integer, Durum As DurumTip)
+            Dim sqlCon As SqlConnection = New SqlConnection
             Try
                 Dim sorgu As String = ""
                 If Durum = DurumTip.Tümü Then
@@ -499,7 +510,6 @@ Public Class Repository
                     Firmas = "AND SIRID = " & Firma & ""
                 End If
 
-                Dim sqlCon As SqlConnection = New SqlConnection
                 sqlCon.ConnectionString = Con.ConnectionString
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
                 sqlCon.Open()
@@ -514,6 +524,8 @@ Public Class Repository
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw ex
+            Finally
+                sqlCon.Close()
             End Try
         End Sub
     End Class
@@ -545,8 +557,8 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Con As SqlConnection, ByVal Catalog As String)
+            Dim sqlCon As SqlConnection = New SqlConnection
             Try
-                Dim sqlCon As SqlConnection = New SqlConnection
                 sqlCon.ConnectionString = Con.ConnectionString
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
                 sqlCon.Open()
@@ -558,6 +570,8 @@ Public Class Repository
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
+            Finally
+                sqlCon.Close()
             End Try
         End Sub
     End Class
@@ -589,8 +603,8 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Con As SqlConnection, ByVal Catalog As String)
+            Dim sqlCon As SqlConnection = New SqlConnection
             Try
-                Dim sqlCon As SqlConnection = New SqlConnection
                 sqlCon.ConnectionString = Con.ConnectionString
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
                 sqlCon.Open()
@@ -602,6 +616,8 @@ Public Class Repository
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
+            Finally
+                sqlCon.Close()
             End Try
         End Sub
     End Class
@@ -635,8 +651,8 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Con As SqlConnection, ByVal Catalog As String)
+            Dim sqlCon As SqlConnection = New SqlConnection
             Try
-                Dim sqlCon As SqlConnection = New SqlConnection
                 sqlCon.ConnectionString = Con.ConnectionString
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
                 sqlCon.Open()
@@ -648,6 +664,8 @@ Public Class Repository
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
+            Finally
+                sqlCon.Close()
             End Try
         End Sub
     End Class
@@ -697,6 +715,7 @@ Public Class Repository
                 Me.Properties.ValueMember = "id"
                 Me.Properties.DisplayMember = "name"
             Catch ex As Exception
+                Throw ex
             End Try
         End Sub
     End Class
@@ -709,8 +728,8 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Connection As System.Data.SqlClient.SqlConnection, ByVal Catalog As String)
+            Dim Con As SqlConnection = New SqlConnection
             Try
-                Dim Con As SqlConnection = New SqlConnection
                 Con.ConnectionString = Connection.ConnectionString
                 If Con.State = ConnectionState.Open Then Con.Close()
                 Con.Open()
@@ -722,6 +741,8 @@ Public Class Repository
                 If Con.State = ConnectionState.Open Then Con.Close()
             Catch ex As Exception
                 Throw ex
+            Finally
+                Con.Close()
             End Try
         End Sub
     End Class
@@ -755,8 +776,8 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Con As SqlConnection, ByVal Catalog As String)
+            Dim sqlCon As SqlConnection = New SqlConnection
             Try
-                Dim sqlCon As SqlConnection = New SqlConnection
                 sqlCon.ConnectionString = Con.ConnectionString
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
                 sqlCon.Open()
@@ -768,6 +789,8 @@ Public Class Repository
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
+            Finally
+                sqlCon.Close()
             End Try
         End Sub
     End Class
@@ -800,8 +823,8 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Con As SqlConnection, ByVal Catalog As String)
+            Dim sqlCon As SqlConnection = New SqlConnection
             Try
-                Dim sqlCon As SqlConnection = New SqlConnection
                 sqlCon.ConnectionString = Con.ConnectionString
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
                 sqlCon.Open()
@@ -813,6 +836,8 @@ Public Class Repository
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw ex
+            Finally
+                sqlCon.Close()
             End Try
         End Sub
     End Class
@@ -845,8 +870,8 @@ Public Class Repository
         Inherits DataTable
 
         Public Sub New(ByVal Con As SqlConnection, ByVal Catalog As String)
+            Dim sqlCon As SqlConnection = New SqlConnection
             Try
-                Dim sqlCon As SqlConnection = New SqlConnection
                 sqlCon.ConnectionString = Con.ConnectionString
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
                 sqlCon.Open()
@@ -861,6 +886,8 @@ Public Class Repository
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
+            Finally
+                sqlCon.Close()
             End Try
         End Sub
     End Class
