@@ -53,7 +53,7 @@ Public Class IConvert
                 tmpStr = "0"
             Else
                 If Deger.EditValue.ToString() = "" Then
-                    tmpStr = CType(0, Decimal)
+                    tmpStr = "0"
                 Else
                     tmpStr = CType(Deger.EditValue, Decimal)
                 End If

@@ -304,7 +304,7 @@ Public Class Repository
                 Dim Add As SqlDataAdapter = New SqlDataAdapter(Com)
                 ' Fill creates the id and name columns from the result set, because the table
                 ' starts with none.
-                Add.Fill(CType(Me, DataTable))
+                Add.Fill(Me)
                 If Con.State = ConnectionState.Open Then Con.Close()
             Catch ex As Exception
                 Throw ex
@@ -469,7 +469,7 @@ Public Class Repository
                 sqlCom.Connection = sqlCon
                 sqlCom.CommandText = "select SICILID id, SICILUNVAN name FROM " & Catalog & "..TIK_SICIL WITH(NOLOCK) ORDER BY name"
                 Dim sqlAd As SqlDataAdapter = New SqlDataAdapter(sqlCom)
-                sqlAd.Fill(CType(Me, DataTable))
+                sqlAd.Fill(Me)
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw ex
@@ -520,7 +520,7 @@ Public Class Repository
                 ' joined between the parts supplies the space that Firmas lacks.
                 sqlCom.CommandText = "select SICILID id, SICILUNVAN name FROM " & Catalog & "..TIK_SICIL WITH(NOLOCK) " & sorgu & " " & Firmas & " ORDER BY name"
                 Dim sqlAd As SqlDataAdapter = New SqlDataAdapter(sqlCom)
-                sqlAd.Fill(CType(Me, DataTable))
+                sqlAd.Fill(Me)
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw ex
@@ -566,7 +566,7 @@ Public Class Repository
                 sqlCom.Connection = sqlCon
                 sqlCom.CommandText = "SELECT TANDEPID id,TANDEPACIK name FROM " & Catalog & "..TIK_TANDEPARTMAN WITH(NOLOCK) order by TANDEPID"
                 Dim sqlAd As SqlDataAdapter = New SqlDataAdapter(sqlCom)
-                sqlAd.Fill(CType(Me, DataTable))
+                sqlAd.Fill(Me)
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
@@ -612,7 +612,7 @@ Public Class Repository
                 sqlCom.Connection = sqlCon
                 sqlCom.CommandText = "SELECT TANAYRILID id,TANAYRILACIKLAMA name FROM " & Catalog & "..TIK_TANAYRILIS WITH(NOLOCK) order by TANAYRILID"
                 Dim sqlAd As SqlDataAdapter = New SqlDataAdapter(sqlCom)
-                sqlAd.Fill(CType(Me, DataTable))
+                sqlAd.Fill(Me)
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
@@ -660,7 +660,7 @@ Public Class Repository
                 sqlCom.Connection = sqlCon
                 sqlCom.CommandText = "SELECT TANMESID id,TANMESACIKLAMA name FROM " & Catalog & "..TIK_TANMESLEK WITH(NOLOCK) order by TANMESID"
                 Dim sqlAd As SqlDataAdapter = New SqlDataAdapter(sqlCom)
-                sqlAd.Fill(CType(Me, DataTable))
+                sqlAd.Fill(Me)
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
@@ -737,7 +737,7 @@ Public Class Repository
                 Com.Connection = Con
                 Com.CommandText = "select IZINTANID id,IZINTANACIKLAMA name from " & Catalog & "..TIK_IZINTAN ORDER BY IZINTANACIKLAMA"
                 Dim Ad As SqlDataAdapter = New SqlDataAdapter(Com)
-                Ad.Fill(CType(Me, DataTable))
+                Ad.Fill(Me)
                 If Con.State = ConnectionState.Open Then Con.Close()
             Catch ex As Exception
                 Throw ex
@@ -785,7 +785,7 @@ Public Class Repository
                 sqlCom.Connection = sqlCon
                 sqlCom.CommandText = "SELECT GUZERGAHID id,GUZERGAHADI name FROM " & Catalog & "..TIK_SERVISGUZERGAH WITH(NOLOCK) order by GUZERGAHID"
                 Dim sqlAd As SqlDataAdapter = New SqlDataAdapter(sqlCom)
-                sqlAd.Fill(CType(Me, DataTable))
+                sqlAd.Fill(Me)
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
@@ -832,7 +832,7 @@ Public Class Repository
                 sqlCom.Connection = sqlCon
                 sqlCom.CommandText = "SELECT TANTUTID id,TANTUTTIP name FROM " & Catalog & "..TIK_TANTUTANAKTIP WITH(NOLOCK) order by TANTUTID"
                 Dim sqlAd As SqlDataAdapter = New SqlDataAdapter(sqlCom)
-                sqlAd.Fill(CType(Me, DataTable))
+                sqlAd.Fill(Me)
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw ex
@@ -882,7 +882,7 @@ Public Class Repository
                 ' NULL. Rows are ordered by PERID, not by name.
                 sqlCom.CommandText = "SELECT PERID id,PERADI + ' ' + PERSOYAD name FROM " & Catalog & "..TIK_PERSONEL WITH(NOLOCK) order by PERID"
                 Dim sqlAd As SqlDataAdapter = New SqlDataAdapter(sqlCom)
-                sqlAd.Fill(CType(Me, DataTable))
+                sqlAd.Fill(Me)
                 If sqlCon.State = ConnectionState.Open Then sqlCon.Close()
             Catch ex As Exception
                 Throw
