@@ -7,10 +7,8 @@ Public Class ISnap
     Dim Baglan As New SqlClient.SqlConnection(ObredexCommon.Islemler.Command.Connection.ConnectionString)
     Dim Msg As New Messages(ObredexCommon.Islemler.ApplicationName)
 
-    Public Sub SnapView(_Doskod As String, PerId As Integer)
+    Public Sub SnapView(DosKod As String, PerId As Integer)
         Try
-            Dim DosKod As String = _Doskod
-            Dim Dosya As String = ObredexCommon.Islemler.Path.DizaynPath & "\" & DosKod & ".rcp"
             Dim td As New DevExpress.Snap.SnapControl
             td.Document.Text = ""
             SnapDocumentLoad(td, DosKod)
