@@ -72,11 +72,11 @@ Public Class Repository
     ''' </summary>
     Public Sub LookDepartman(Con As SqlConnection, Catalog As String, look As DevExpress.XtraEditors.LookUpEdit)
         Try
-            Dim CmId As New DevExpress.XtraEditors.Controls.LookUpColumnInfo("id", "Id")
+            Dim ClmId As New DevExpress.XtraEditors.Controls.LookUpColumnInfo("id", "Id")
             Dim ClmName As New DevExpress.XtraEditors.Controls.LookUpColumnInfo("name", "Lütfen Seçim Yapınız ...")
-            CmId.Visible = False
+            ClmId.Visible = False
             look.Properties.Columns.Clear()
-            look.Properties.Columns.Add(CmId)
+            look.Properties.Columns.Add(ClmId)
             look.Properties.Columns.Add(ClmName)
             look.Properties.DataSource = New PelviVia.Library.Repository.Departman(Con, Catalog)
             look.Properties.ValueMember = "id"
@@ -205,11 +205,11 @@ Public Class Repository
     Public Sub LookPersonel(Con As SqlConnection, Catalog As String, look As DevExpress.XtraEditors.LookUpEdit)
         Try
             look.Properties.Columns.Clear()
-            Dim clm0 As New DevExpress.XtraEditors.Controls.LookUpColumnInfo("id", "Id")
-            Dim clm1 As New DevExpress.XtraEditors.Controls.LookUpColumnInfo("name", "Adı Soyadı")
-            clm0.Visible = False
-            look.Properties.Columns.Add(clm0)
-            look.Properties.Columns.Add(clm1)
+            Dim clmId As New DevExpress.XtraEditors.Controls.LookUpColumnInfo("id", "Id")
+            Dim clmName As New DevExpress.XtraEditors.Controls.LookUpColumnInfo("name", "Adı Soyadı")
+            clmId.Visible = False
+            look.Properties.Columns.Add(clmId)
+            look.Properties.Columns.Add(clmName)
             look.Properties.DataSource = New PelviVia.Library.Repository.Personel(Con, Catalog)
             look.Properties.ValueMember = "id"
             look.Properties.DisplayMember = "name"
@@ -301,10 +301,10 @@ Public Class Repository
                 ' Server accepts the alias name in ORDER BY.
                 Com.CommandText = "select SIRID id, SIRAD name FROM " & Catalog & "..TIK_TANSIRKET WITH(NOLOCK) " & sorgu & ""
 
-                Dim Add As SqlDataAdapter = New SqlDataAdapter(Com)
+                Dim Ad As SqlDataAdapter = New SqlDataAdapter(Com)
                 ' Fill creates the id and name columns from the result set, because the table
                 ' starts with none.
-                Add.Fill(Me)
+                Ad.Fill(Me)
                 If Con.State = ConnectionState.Open Then Con.Close()
             Catch ex As Exception
                 Throw ex
